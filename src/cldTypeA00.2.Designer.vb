@@ -1,0 +1,4 @@
+Partial Class cldTypeA00
+    Inherits cldBase
+
+End Class

@@ -1,0 +1,4 @@
+Partial Class cldTypeA00
+    Inherits PM_HIP.cldBase
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class cldTypeB00
+    Inherits cldBase
+
+End Class

@@ -1,0 +1,4 @@
+Partial Class cldTypeB00
+    Inherits PM_HIP.cldBase
+
+End Class
