@@ -1,4 +1,0 @@
-Partial Class cldTypeA00
-    Inherits cldBase
-
-End Class

@@ -1,4 +1,0 @@
-Partial Class cldTypeA00
-    Inherits PM_HIP.cldBase
-
-End Class

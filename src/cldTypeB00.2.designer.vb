@@ -1,4 +1,0 @@
-Partial Public Class cldTypeB00
-    Inherits cldBase
-
-End Class

@@ -1,4 +1,0 @@
-Partial Class cldTypeB00
-    Inherits PM_HIP.cldBase
-
-End Class
