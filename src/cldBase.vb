@@ -200,6 +200,70 @@ Public Class cldBase
         ClientSize = New Size(Math.Max(ClientSize.Width, row.PreferredSize.Width + 16), mTop + 8)
     End Sub
 
+    ''' <summary>
+    ''' 基本情報（A00 / B00 共通）の入力行
+    ''' </summary>
+    Protected Sub AddInfoRows()
+        AddRow("作成日", "dtpCreateDate")
+        AddRow("調査依頼主", "txtTyousaIrainushi")
+        AddRow("調査立会者", "txtTyousaTachiaisya")
+        AddRow("建物名称", "txtTatemonoName")
+        AddRow("所在地", "txtLocation=400", "rdoLocationType1=住居表示", "rdoLocationType2=地番")
+        AddRow("マンション名", "txtMansionName", "txtRoomNo=80")
+        AddRow("構造種別", "rdoConstructionType1=木造", "rdoConstructionType2=鉄骨造", "rdoConstructionType3=鉄筋コンクリート造等")
+        AddRow("階数（地上・地下）", "txtGroundFloor=60", "txtBasementFloor=60")
+        AddRow("延床面積（㎡）", "txtFloorSpace=100")
+        AddRow("調査日", "dtpInspectionDate")
+        AddRow("調査時間", "ddlHourFrom=" & Numbers(0, 23, 1), "ddlMinuteFrom=" & Numbers(0, 55, 5), "ddlHourTo=" & Numbers(0, 23, 1), "ddlMinuteTo=" & Numbers(0, 55, 5))
+        AddRow("天候", "ddlWeather=晴,曇,雨,雪")
+        AddRow("建物の種類", "rdoBuildingType1=一戸建ての住宅", "rdoBuildingType2=共同住宅等")
+        AddRow("", "rdoBuildingType3=住戸型", "rdoBuildingType4=住棟型")
+        AddRow("調査者氏名", "txtEngineerName")
+        AddRow("講習実施機関", "txtLectureInstitution", "txtCertificateNo=160")
+        AddRow("建築士", "rdoEngineerType1=一級", "rdoEngineerType2=二級", "rdoEngineerType3=木造")
+        AddRow("建築士登録", "rdoEngineerRegistType1=大臣", "rdoEngineerRegistType2=知事", "txtEngineerRegistName=100", "txtEngineerRegistNo=120")
+        AddRow("建築士事務所", "txtOfficeName", "txtOfficeRegistName=100", "txtOfficeRegistNo=120")
+    End Sub
+
+    ''' <summary>
+    ''' 部位ごとの調査結果の一覧行（pPrefix & "01_Result1" … の 3 択）
+    ''' </summary>
+    Protected Sub AddResultRows(ByVal pPrefix As String, ByVal pFrom As Integer, ByVal pTo As Integer)
+        For i = pFrom To pTo
+            Dim part = pPrefix & i.ToString("00")
+            AddRow("【" & i.ToString("00") & "】", part & "_Result1=該当あり", part & "_Result2=該当なし", part & "_Result3=調査できなかった")
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' 耐震性に関する書類の確認（A14 / B20）：どちらの書類か(Check1)と、確認した書類(Check2_* / Check5_*)
+    ''' </summary>
+    Protected Sub AddDocumentChecks()
+        AddRow("確認した書類", "Check1_1=新耐震基準への適合を確認できる書類", "Check1_2=耐震性を確かめる書類")
+        AddRow("", DocumentChecks.Take(5).ToArray())
+        AddRow("", DocumentChecks.Skip(5).Take(4).ToArray())
+        AddRow("", DocumentChecks.Skip(9).ToArray())
+    End Sub
+
+    ''' <summary>書類の確認の項目（名前=書類名）</summary>
+    Public Shared ReadOnly DocumentChecks As String() = {"Check2_a=確認済証", "Check2_i=検査済証", "Check2_u=確認台帳記載事項照明",
+        "Check2_e=新築時の建設住宅性能評価書", "Check2_o=（新築）住宅瑕疵担保責任保険の付保証明書",
+        "Check5_a=既存住宅に係る建設住宅性能評価書（耐震等級1以上のもの）", "Check5_i=既存住宅売買瑕疵保険の付保証明書",
+        "Check5_u=耐震基準適合証明書", "Check5_e=住宅耐震改修証明書", "Check5_o=耐震診断の結果報告書",
+        "Check5_ka=固定資産税減額証明書", "Check5_ki=構造計算書", "Check5_ke=構造確認書"}
+
+    ''' <summary>選ばれているボタンの番号（1 から。無ければ 0）</summary>
+    Protected Shared Function Choice(ParamArray pButtons() As RadioButton) As Integer
+        Return Array.FindIndex(pButtons, Function(b) b.Checked) + 1
+    End Function
+
+    ''' <summary>pValue 番目のボタンだけを選ぶ（範囲外ならすべて外す）</summary>
+    Protected Shared Sub SetChoice(ByVal pValue As Integer, ParamArray pButtons() As RadioButton)
+        For i = 0 To pButtons.Length - 1
+            pButtons(i).Checked = (i + 1 = pValue)
+        Next
+    End Sub
+
     ''' <summary>時刻の選択肢（"00","05",…）</summary>
     Protected Shared Function Numbers(ByVal pFrom As Integer, ByVal pTo As Integer, ByVal pStep As Integer) As String
         Return String.Join(",", Enumerable.Range(0, (pTo - pFrom) \ pStep + 1).Select(Function(i) (pFrom + i * pStep).ToString("00")))

@@ -177,4 +177,13 @@ Partial Class cldTypeA00
     Friend WithEvents Panel5 As System.Windows.Forms.Panel
     Friend WithEvents Label26 As System.Windows.Forms.Label
     Friend WithEvents Label25 As System.Windows.Forms.Label
+
+    'メモ: 入力行は cldBase.AddRow が宣言済みのコントロールを名前で作って並べます。
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        AddInfoRows()
+        AddResultRows("A", 1, 14)
+        AddRow("書類の名称", "txtDocumentName=600")
+        AddRow("総合判定", "Judgment1=劣化事象等あり", "Judgment2=劣化事象等なし")
+    End Sub
 End Class

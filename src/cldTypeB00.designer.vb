@@ -212,4 +212,16 @@ Partial Class cldTypeB00
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents dtpCreateDate As System.Windows.Forms.DateTimePicker
     Friend WithEvents Label1 As System.Windows.Forms.Label
+
+    'メモ: 入力行は cldBase.AddRow が宣言済みのコントロールを名前で作って並べます。
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        AddInfoRows()
+        AddResultRows("B", 1, 10)
+        AddRow("【10】蟻害", "B10_Check2_1=該当あり", "B10_Check2_2=該当なし", "B10_Check2_3=調査できなかった")
+        AddRow("【10】腐朽・腐食", "B10_Check3_1=該当あり", "B10_Check3_2=該当なし", "B10_Check3_3=調査できなかった")
+        AddResultRows("B", 11, 20)
+        AddRow("書類の名称", "txtDocumentName=600")
+        AddRow("総合判定", "Judgment1=劣化事象等あり", "Judgment2=劣化事象等なし")
+    End Sub
 End Class
