@@ -22,7 +22,7 @@ Public Class FrmPhotos
     ''' <summary>部位フォームの一覧</summary>
     Public Property tgFrmList As Dictionary(Of String, Form)
 
-    Friend WithEvents lstPhotos As New ListBox With {.Dock = DockStyle.Top, .Height = 120}
+    Friend WithEvents lstPhotos As New ListBox With {.Name = "lstPhotos", .Dock = DockStyle.Top, .Height = 120}
     Friend WithEvents picPhoto As New PictureBox With {.Dock = DockStyle.Fill, .SizeMode = PictureBoxSizeMode.Zoom}
     Friend WithEvents btnAdd As New Button With {.Text = "写真追加", .Width = 90}
     Friend WithEvents btnDelete As New Button With {.Text = "写真削除", .Width = 90}
@@ -53,6 +53,10 @@ Public Class FrmPhotos
         lstPhotos.Items.Clear()
         lstPhotos.Items.AddRange(Photos.Select(Function(p) p.FileName).ToArray())
         If Insp < lstPhotos.Items.Count Then lstPhotos.SelectedIndex = Insp Else ShowPhoto()
+    End Sub
+
+    Private Sub FrmPhotos_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Display()
     End Sub
 
     Private Sub lstPhotos_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstPhotos.SelectedIndexChanged
