@@ -3,7 +3,10 @@
  * named by the environment variable NMTP_ROOT (default "Devices" in the current folder) holds one
  * subfolder per device.  A path whose first part names such a device ("Camera\DCIM\a.jpg") is a
  * device path and lies under that folder; any other path is an ordinary local path.
- * Strings are UTF-16 as the Unicode declarations pass them; errors are reported through errno
+ * Strings come back UTF-16.  Strings passed in are UTF-16 from the DllImport declarations, but Mono
+ * passes those of the VB Declare statements (ByRef VBByRefStr) as UTF-8, so each one is read as
+ * UTF-8 unless it looks like UTF-16 (a zero second byte, or bytes that are not UTF-8).
+ * Errors are reported through errno
  * with the Windows codes that src/nMtp reads with Marshal.GetLastWin32Error.
  * The dialogs cannot ask anybody: they answer from the folder they are given (the file named, or
  * the files that match the filter), as a user who accepts what is offered. */
@@ -36,7 +39,7 @@ enum { COPY_FAIL_EXISTS = 1, COPY_NEWER = 16, COPY_SUB_FOLDER = 256, COPY_ALL_NO
 #define INVALID_HANDLE ((void *)(intptr_t)-1)
 
 /* ---- strings and paths ---- */
-static void to_utf8(const WCHAR *w, char *out, size_t size)
+static void utf16_to_utf8(const WCHAR *w, char *out, size_t size)
 {
     size_t n = 0;
     for (; w && *w && n + 4 < size; w++) {
@@ -48,6 +51,24 @@ static void to_utf8(const WCHAR *w, char *out, size_t size)
         else { out[n++] = 0xF0 | c >> 18; out[n++] = 0x80 | (c >> 12 & 0x3F); out[n++] = 0x80 | (c >> 6 & 0x3F); out[n++] = 0x80 | (c & 0x3F); }
     }
     out[n] = 0;
+}
+
+static int is_utf8(const unsigned char *b)
+{
+    if (b[0] && !b[1]) return 0;
+    while (*b) {
+        int n = *b < 0x80 ? 0 : *b >= 0xF0 && *b < 0xF8 ? 3 : *b >= 0xE0 ? 2 : *b >= 0xC2 ? 1 : -1;
+        if (n < 0 || (*b >= 0xF8)) return 0;
+        for (b++; n > 0; n--, b++) if ((*b & 0xC0) != 0x80) return 0;
+    }
+    return 1;
+}
+
+/* A string passed in, as UTF-8. */
+static void to_utf8(const WCHAR *w, char *out, size_t size)
+{
+    if (w && is_utf8((const unsigned char *)w)) snprintf(out, size, "%s", (const char *)w);
+    else utf16_to_utf8(w, out, size);
 }
 
 static void to_utf16(const char *s, WCHAR *out, size_t size)
@@ -403,7 +424,7 @@ int NMtpCopyFolderNext(void *handle, WCHAR *src_name, int src_length, WCHAR *dst
     if (c->next >= c->count) return 0;
     COPY_ITEM *it = &c->items[c->next];
     char s[4096];
-    to_utf8(it->wsrc, s, sizeof(s));
+    utf16_to_utf8(it->wsrc, s, sizeof(s));
     to_utf16(s, src_name, src_length);
     to_utf16(s, dst_name, dst_length);
     return copy_next(c, result, error_code);

@@ -25,12 +25,12 @@ Namespace nMtp
 
 #Region "プロパティ"
 
-        Private m_DefaultExt As String
-        Private m_FileName As String
-        Private m_Filter As String
+        Private m_DefaultExt As String = ""
+        Private m_FileName As String = ""
+        Private m_Filter As String = ""
         Private m_FilterIndex As Integer
-        Private m_InitialDirectory As String
-        Private m_Title As String
+        Private m_InitialDirectory As String = ""
+        Private m_Title As String = ""
         Private m_Handle As IntPtr
         Private m_CheckFileExists As Boolean
         Private m_CheckPathExists As Boolean
