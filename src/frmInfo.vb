@@ -251,12 +251,12 @@ Public Class frmInfo
             ' 読込まれている保存データより最新の保存データが存在するか確認
             ' 存在する場合は比較対象を更新
             For Each elem In tgtDir
-                If maxTime > System.IO.File.GetLastWriteTime(tgtDir(0) & "\SAVE.xml") Then
-                    maxTime = System.IO.File.GetLastWriteTime(tgtDir(0) & "\SAVE.xml")
+                If maxTime > System.IO.File.GetLastWriteTime(elem & "\SAVE.xml") Then
+                    maxTime = System.IO.File.GetLastWriteTime(elem & "\SAVE.xml")
 
                     ' 取得された比較対象がルート保存データより新しい場合、読込対象のXMLパスに格納
                     If maxTime > _Time Then
-                        maxSaveFolder = tgtDir(0) & "\SAVE.xml"
+                        maxSaveFolder = elem & "\SAVE.xml"
                     End If
                 End If
             Next
