@@ -160,7 +160,7 @@ Public Class cldBase
     ''' 1 行が 1 つのパネルなので、行ごとに RadioButton の組になります。
     ''' </summary>
     Protected Sub AddRow(ByVal pCaption As String, ParamArray pItems() As String)
-        Dim row As New FlowLayoutPanel With {.AutoSize = True, .WrapContents = False, .Location = New Point(8, mTop), .Name = "pnlRow" & Controls.Count}
+        Dim row As New FlowLayoutPanel With {.AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .WrapContents = False, .Location = New Point(8, mTop), .Name = "pnlRow" & Controls.Count}
         row.Controls.Add(New Label With {.Text = pCaption, .AutoSize = pItems.Length = 0, .Width = 170, .Height = 24, .TextAlign = ContentAlignment.MiddleLeft})
 
         For Each item In pItems
