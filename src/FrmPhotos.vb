@@ -24,13 +24,13 @@ Public Class FrmPhotos
 
     Friend WithEvents lstPhotos As New ListBox With {.Name = "lstPhotos", .Dock = DockStyle.Top, .Height = 120}
     Friend WithEvents picPhoto As New PictureBox With {.Dock = DockStyle.Fill, .SizeMode = PictureBoxSizeMode.Zoom}
-    Friend WithEvents btnAdd As New Button With {.Text = "写真追加", .Width = 90}
-    Friend WithEvents btnDelete As New Button With {.Text = "写真削除", .Width = 90}
+    Friend WithEvents btnAdd As New Button With {.Text = "写真追加", .Width = 90, .Height = 32}
+    Friend WithEvents btnDelete As New Button With {.Text = "写真削除", .Width = 90, .Height = 32}
 
     Public Sub New()
         Name = "FrmPhotos"
         Text = "写真"
-        Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 36}
+        Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 42}
         buttons.Controls.AddRange(New Control() {btnAdd, btnDelete})
         Controls.AddRange(New Control() {picPhoto, lstPhotos, buttons})
     End Sub

@@ -59,7 +59,10 @@ Public Class frmPrint
 
     Private Sub btnPrint_Click(sender As Object, e As EventArgs) Handles btnPrint.Click
         Using dlg As New PrintDialog With {.Document = Document}
-            If dlg.ShowDialog(Me) = DialogResult.OK Then Document.Print()
+            If dlg.ShowDialog(Me) = DialogResult.OK Then
+                Document.PrintController = New StandardPrintController
+                Document.Print()
+            End If
         End Using
     End Sub
 

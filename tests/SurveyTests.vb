@@ -37,6 +37,22 @@ Public Class SurveyTests
     End Sub
 
     <Fact>
+    Sub NewSurvey_StartsWithTheInitialInfoOfTheSettingsFile()
+        Dim conf = clsConfig.FilePath
+        Dim keep = File.ReadAllText(conf)
+        File.WriteAllText(conf, keep.Replace("<InitialUse>false", "<InitialUse>true").Replace("<EngineerName>", "<EngineerName>山田").Replace("<EngineerType>0", "<EngineerType>2").Replace("<OfficeRegistNo>", "<OfficeRegistNo>123"))
+        Try
+            Dim info = OpenSurvey(clsConst.InputType.A)
+            Assert.Equal("山田", Ctl(Of TextBox)(Section(info, "基本情報"), "txtEngineerName").Text)
+            Assert.True(Ctl(Of RadioButton)(Section(info, "基本情報"), "rdoEngineerType2").Checked)
+            Assert.Equal("123", Ctl(Of TextBox)(Section(info, "基本情報"), "txtOfficeRegistNo").Text)
+            info.Close()
+        Finally
+            File.WriteAllText(conf, keep)
+        End Try
+    End Sub
+
+    <Fact>
     Sub TypeB_Summary_FollowsTheSectionResults()
         Dim info = OpenSurvey(clsConst.InputType.B)
         Ctl(Of RadioButton)(Section(info, "【１０】 蟻害・腐朽等(構造)"), "Check3_1").Checked = True
