@@ -283,6 +283,8 @@ Partial Public Class cldTypeA00
                     rdoBuildingType1.Checked = True
                 Case 2
                     rdoBuildingType2.Checked = True
+                    rdoBuildingType3.Checked = False
+                    rdoBuildingType4.Checked = False
                 Case 3
                     rdoBuildingType2.Checked = True
                     rdoBuildingType3.Checked = True

@@ -239,7 +239,7 @@ Public Class frmInfo
         ' candidates.
         If tgtDir IsNot Nothing AndAlso tgtDir.Length > 0 Then
             Dim _Time As DateTime = DateTime.Now
-            Dim maxTime As DateTime = DateTime.Now
+            Dim maxTime As DateTime = DateTime.MinValue
             ' Receives the full path of a subfolder SAVE.xml only when one is judged newer than
             ' the root file. An empty value means the root file is used.
             Dim maxSaveFolder As String = String.Empty
@@ -251,7 +251,7 @@ Public Class frmInfo
             ' 読込まれている保存データより最新の保存データが存在するか確認
             ' 存在する場合は比較対象を更新
             For Each elem In tgtDir
-                If maxTime > System.IO.File.GetLastWriteTime(elem & "\SAVE.xml") Then
+                If System.IO.File.GetLastWriteTime(elem & "\SAVE.xml") > maxTime Then
                     maxTime = System.IO.File.GetLastWriteTime(elem & "\SAVE.xml")
 
                     ' 取得された比較対象がルート保存データより新しい場合、読込対象のXMLパスに格納
@@ -911,6 +911,7 @@ Public Class frmInfo
         frmPrint.StartPosition = FormStartPosition.CenterScreen
         ' Modal: this form waits until the print window is closed.
         frmPrint.ShowDialog()
+        frmPrint.Dispose()
 
 
     End Sub
@@ -979,6 +980,9 @@ Public Class frmInfo
                     If IsData() = True Then
                         '保存処理
                         DataSave()
+                        ' A declined overwrite or a failed write leaves the edits unsaved, so the
+                        ' form stays open.
+                        If m_LoadData <> GetXmlText(Data) Then Return
                     Else
                         ' A failed validation keeps the form open so the building name can be
                         ' corrected.
@@ -1223,7 +1227,10 @@ Public Class frmInfo
 
         Else
             '上書き
-            If SaveFolder <> SavePath Then
+            ' A save path that finds the survey's own folder under another spelling (or in other
+            ' letter case where names ignore case) is no other folder, and nothing moves.
+            If SaveFolder <> SavePath AndAlso Not (System.IO.Directory.Exists(SavePath) AndAlso _
+                String.Compare(IO.Path.GetFullPath(SaveFolder), IO.Path.GetFullPath(SavePath), True) = 0) Then
 
                 ' The building name changed, and another folder already uses the new name.
                 If System.IO.Directory.Exists(SavePath) Then

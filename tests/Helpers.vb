@@ -20,15 +20,15 @@ Module Helpers
         Return pObj.GetType().GetField(pName, Flags).GetValue(pObj)
     End Function
 
-    ''' <summary>pAction の間に出たメッセージボックスに pResult で答え、出た文を返す</summary>
-    Function Answer(ByVal pResult As DialogResult, ByVal pAction As Action) As List(Of String)
+    ''' <summary>pAction の間に出たメッセージボックスに pResult で（pNext があれば 2 つ目からは pNext で）答え、出た文を返す</summary>
+    Function Answer(ByVal pResult As DialogResult, ByVal pAction As Action, Optional ByVal pNext As DialogResult = DialogResult.None) As List(Of String)
         Dim texts As New List(Of String)
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    For Each f In Application.OpenForms.Cast(Of Form).ToList()
                                        If f.GetType().Name.Contains("MessageBox") Then
                                            texts.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)) & " " & Field(f, "msgbox_text"))
-                                           f.DialogResult = pResult
+                                           f.DialogResult = If(texts.Count > 1 AndAlso pNext <> DialogResult.None, pNext, pResult)
                                        End If
                                    Next
                                End Sub

@@ -20,7 +20,28 @@ Public Class SurveyTests
         ' 基本情報の一覧と総合判定
         Assert.True(Ctl(Of RadioButton)(Section(again, "基本情報"), "A04_Result1").Checked)
         Assert.True(Ctl(Of RadioButton)(Section(again, "基本情報"), "Judgment1").Checked)
+        ' 建物の種類 4 の後に 2 を読めば 2 のまま保存する
+        Dim data As New Inspection With {.Info = New InspectionInfo With {.BuildingType = 4}}
+        Section(again, "基本情報").Read(data)
+        data.Info.BuildingType = 2
+        Section(again, "基本情報").Read(data)
+        Section(again, "基本情報").Save(data)
+        Assert.Equal(2, data.Info.BuildingType)
         again.Close()
+    End Sub
+
+    <Fact>
+    Sub Open_FolderWithSavesInSubfolders_LoadsTheNewest()
+        Dim folder = CleanSave("新旧")
+        For Each item In {("", "ルート", -3), ("\sub1", "古い", -2), ("\sub2", "新しい", -1)}
+            Directory.CreateDirectory(folder & item.Item1)
+            Dim file = folder & item.Item1 & "\SAVE.xml"
+            Call New clsSaveFile().Save(file, New Inspection With {.Info = New InspectionInfo With {.TatemonoName = item.Item2}})
+            IO.File.SetLastWriteTime(file, DateTime.Now.AddHours(item.Item3))
+        Next
+        Dim info = OpenSurvey(clsConst.InputType.A, folder)
+        Assert.Equal("新しい", Ctl(Of TextBox)(Section(info, "基本情報"), "txtTatemonoName").Text)
+        info.Close()
     End Sub
 
     <Fact>
@@ -97,6 +118,15 @@ Public Class SurveyTests
         Assert.True(info.Visible)
         Answer(DialogResult.No, Sub() Call_(info, "btnClose_Click", Nothing, EventArgs.Empty))
         Assert.True(info.IsDisposed OrElse Not info.Visible)
+
+        ' 保存を選んでも同名の上書きをやめれば閉じない
+        Directory.CreateDirectory(CleanSave("同名"))
+        Dim dup = OpenSurvey(clsConst.InputType.A)
+        Ctl(Of TextBox)(Section(dup, "基本情報"), "txtTatemonoName").Text = "同名"
+        texts = Answer(DialogResult.Yes, Sub() Call_(dup, "btnClose_Click", Nothing, EventArgs.Empty), DialogResult.No)
+        Assert.Contains(texts, Function(t) t.Contains("同一の[建物名称]"))
+        Assert.True(dup.Visible)
+        dup.Close()
     End Sub
 
     <Fact>
@@ -106,6 +136,20 @@ Public Class SurveyTests
         Assert.Contains(texts, Function(t) t.Contains("[建物名称]は必須です"))
         Assert.Equal("", Field(info, "SaveFolder"))
         info.Close()
+    End Sub
+
+    <Fact>
+    Sub Save_OfASurveyOpenedUnderAnotherSpelling_KeepsItsFolder()
+        CleanSave("別表記")
+        Dim info = OpenSurvey(clsConst.InputType.A)
+        Ctl(Of TextBox)(Section(info, "基本情報"), "txtTatemonoName").Text = "別表記"
+        Dim folder = Save(info)
+        info.Close()
+        Dim again = OpenSurvey(clsConst.InputType.A, folder.Replace("\", "/"))
+        Ctl(Of TextBox)(Section(again, "基本情報"), "txtTyousaIrainushi").Text = "依頼主"
+        Save(again)
+        again.Close()
+        Assert.Equal("依頼主", New clsSaveFile().Load(folder & "\SAVE.xml").Info.TyousaIrainushi)
     End Sub
 
     <Fact>
