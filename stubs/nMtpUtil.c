@@ -189,14 +189,15 @@ int NMtpGetStatus(const WCHAR *path_name, FIND_DATA *data)
 }
 
 /* ---- find ---- */
-typedef struct { DIR *dir; char folder[4096]; char pattern[1024]; } FIND;
+typedef struct { DIR *dir; char folder[4096]; char pattern[1024]; int device; } FIND;
 
 static int find_next(FIND *f, FIND_DATA *data)
 {
     struct dirent *e;
     char path[8192];
     while ((e = readdir(f->dir)) != NULL) {
-        if (!strcmp(e->d_name, ".") || !strcmp(e->d_name, "..") || !match(f->pattern, e->d_name)) continue;
+        /* An ordinary folder lists "." and ".." as Windows does; a device has neither. */
+        if ((f->device && (!strcmp(e->d_name, ".") || !strcmp(e->d_name, ".."))) || !match(f->pattern, e->d_name)) continue;
         snprintf(path, sizeof(path), "%s/%s", f->folder, e->d_name);
         if (fill(path, e->d_name, data)) return 1;
     }
@@ -208,6 +209,7 @@ void *NMtpFindFirstFile(const WCHAR *file_name, FIND_DATA *data)
     char path[4096];
     local_path(file_name, path, sizeof(path));
     FIND *f = calloc(1, sizeof(FIND));
+    f->device = NMtpCheckDevicePathName(file_name);
     char *slash = strrchr(path, '/');
     snprintf(f->pattern, sizeof(f->pattern), "%s", slash ? slash + 1 : path);
     if (slash) *slash = 0;

@@ -30,6 +30,23 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
+    Sub NMtp_TimesAndSubfolders_AreThoseOfTheFileSystem()
+        Dim root = MakeDevice()
+        Dim time As New DateTime(2026, 1, 2, 3, 4, 5, DateTimeKind.Utc)
+        File.SetLastWriteTimeUtc(Path.Combine(root, "Camera", "DCIM", "a.jpg"), time)
+        Directory.SetLastWriteTimeUtc(Path.Combine(root, "Camera"), time)
+        Assert.Equal(time, nMtp.File.GetLastWriteTimeUtc("Camera\DCIM\a.jpg"))
+        Assert.Equal(time.ToLocalTime, nMtp.File.GetLastWriteTime("Camera\DCIM\a.jpg"))
+        Assert.Equal(time, nMtp.Directory.GetLastWriteTimeUtc("Camera"))
+        Assert.Equal(time.ToLocalTime, nMtp.Directory.GetLastWriteTime("Camera"))
+        Assert.Equal(time, New nMtp.FileInfo("Camera\DCIM\a.jpg").LastWriteTimeUtc)
+        Assert.Equal(time, New nMtp.DirectoryInfo("Camera\DCIM").GetFiles("*.jpg")(0).LastWriteTimeUtc)
+        ' 普通のフォルダの "." と ".." はサブフォルダではない
+        Assert.Equal({"Camera"}, New nMtp.DirectoryInfo(root).GetDirectories().Select(Function(d) d.Name).ToArray())
+        Assert.Equal({Path.Combine(root, "Camera")}, nMtp.Directory.GetDirectories(root))
+    End Sub
+
+    <Fact>
     Sub NMtp_FolderCopy_ReportsEachFile()
         Dim root = MakeDevice()
         Dim dir As New nMtp.Directory

@@ -75,6 +75,7 @@ Namespace nMtp
                         list.Add(name.ToString)
                     End If
                 End While
+                NMtpFindDeviceClose(handle)
             End If
             Return list.ToArray
         End Function
@@ -136,7 +137,8 @@ Namespace nMtp
             handle = NMtpFindFirstFile(System.IO.Path.Combine(path_name, searchPattern), find_data)
             If handle <> INVALID_HANDLE_VALUE Then
                 Do
-                    If (find_data.dwFileAttributes And FILE_ATTRIBUTE_DIRECTORY) = FILE_ATTRIBUTE_DIRECTORY Then
+                    If (find_data.dwFileAttributes And FILE_ATTRIBUTE_DIRECTORY) = FILE_ATTRIBUTE_DIRECTORY _
+                        And find_data.cFileName <> "." And find_data.cFileName <> ".." Then
                         list.Add(System.IO.Path.Combine(path_name, find_data.cFileName.ToString))
                     End If
                 Loop While NMtpFindNextFile(handle, find_data)
@@ -270,11 +272,11 @@ Namespace nMtp
             If NMtpGetStatus(path_name, find_data) Then
                 If (find_data.dwFileAttributes And FILE_ATTRIBUTE_DIRECTORY) = FILE_ATTRIBUTE_DIRECTORY Then
                     If time_type = 1 Then
-                        result = DateTime.FromFileTime((CType(find_data.ftLastWriteTime.dwHighDateTime, Long) << 32) + find_data.ftLastWriteTime.dwLowDateTime)
+                        result = DateTime.FromFileTimeUtc((CType(find_data.ftLastWriteTime.dwHighDateTime, Long) << 32) + find_data.ftLastWriteTime.dwLowDateTime)
                     ElseIf time_type = 0 Then
-                        result = DateTime.FromFileTime((CType(find_data.ftCreationTime.dwHighDateTime, Long) << 32) + find_data.ftCreationTime.dwLowDateTime)
+                        result = DateTime.FromFileTimeUtc((CType(find_data.ftCreationTime.dwHighDateTime, Long) << 32) + find_data.ftCreationTime.dwLowDateTime)
                     ElseIf time_type = 2 Then
-                        result = DateTime.FromFileTime((CType(find_data.ftLastAccessTime.dwHighDateTime, Long) << 32) + find_data.ftLastAccessTime.dwLowDateTime)
+                        result = DateTime.FromFileTimeUtc((CType(find_data.ftLastAccessTime.dwHighDateTime, Long) << 32) + find_data.ftLastAccessTime.dwLowDateTime)
                     End If
                 Else
                     error_message = New Win32Exception(ERROR_PATH_NOT_FOUND).Message
@@ -290,7 +292,7 @@ Namespace nMtp
                 End If
             End If
             If local_flag Then
-                result.ToLocalTime()
+                result = result.ToLocalTime()
             End If
             Return result
         End Function

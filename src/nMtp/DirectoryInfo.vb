@@ -182,11 +182,11 @@ Namespace nMtp
         Dim list As New List(Of DirectoryInfo)
 
         ' The pattern goes straight to the native finder, so only entries at this level are
-        ' returned, and only the folders among them are kept.
+        ' returned, and only the folders among them other than "." and ".." are kept.
         handle = NMtpFindFirstFile(Path.Combine(FullPath, searchPattern), find_data)
         If (handle <> -1) Then
             Do
-                If (CheckDirectory(find_data.dwFileAttributes) = True) Then list.Add(New DirectoryInfo(FullPath, find_data))
+                If (CheckDirectory(find_data.dwFileAttributes) = True) AndAlso (IsDots(find_data.cFileName) = False) Then list.Add(New DirectoryInfo(FullPath, find_data))
             Loop While (NMtpFindNextFile(handle, find_data) <> 0)
             NMtpFindClose(handle)
         End If

@@ -120,11 +120,11 @@ Namespace nMtp
             If NMtpGetStatus(path_name, find_data) Then
                 If (find_data.dwFileAttributes And FILE_ATTRIBUTE_DIRECTORY) = 0 Then
                     If time_type = 1 Then
-                        result = DateTime.FromFileTime((CType(find_data.ftLastWriteTime.dwHighDateTime, Long) << 32) + find_data.ftLastWriteTime.dwLowDateTime)
+                        result = DateTime.FromFileTimeUtc((CType(find_data.ftLastWriteTime.dwHighDateTime, Long) << 32) + find_data.ftLastWriteTime.dwLowDateTime)
                     ElseIf time_type = 0 Then
-                        result = DateTime.FromFileTime((CType(find_data.ftCreationTime.dwHighDateTime, Long) << 32) + find_data.ftCreationTime.dwLowDateTime)
+                        result = DateTime.FromFileTimeUtc((CType(find_data.ftCreationTime.dwHighDateTime, Long) << 32) + find_data.ftCreationTime.dwLowDateTime)
                     ElseIf time_type = 2 Then
-                        result = DateTime.FromFileTime((CType(find_data.ftLastAccessTime.dwHighDateTime, Long) << 32) + find_data.ftLastAccessTime.dwLowDateTime)
+                        result = DateTime.FromFileTimeUtc((CType(find_data.ftLastAccessTime.dwHighDateTime, Long) << 32) + find_data.ftLastAccessTime.dwLowDateTime)
                     End If
                 End If
             Else
@@ -137,7 +137,7 @@ Namespace nMtp
                 End If
             End If
             If local_flag Then
-                result.ToLocalTime()
+                result = result.ToLocalTime()
             End If
             Return result
         End Function

@@ -87,11 +87,11 @@ Namespace nMtp
 
             _attributes = find_data.dwFileAttributes
             ' Each FILETIME arrives as two 32-bit halves joined as high << 32 plus low; for
-            ' example high 1 and low 5 give 4294967301 ticks of 100 ns, which FromFileTime counts
+            ' example high 1 and low 5 give 4294967301 ticks of 100 ns, which FromFileTimeUtc counts
             ' from the FILETIME epoch.
-            _creation_time = DateTime.FromFileTime((CType(find_data.ftCreationTime.dwHighDateTime, Int64) << 32) + find_data.ftCreationTime.dwLowDateTime).ToLocalTime    '作成日時
-            _last_access_time = DateTime.FromFileTime((CType(find_data.ftLastAccessTime.dwHighDateTime, Int64) << 32) + find_data.ftLastAccessTime.dwLowDateTime).ToLocalTime    '最終アクセス日時
-            _last_write_time = DateTime.FromFileTime((CType(find_data.ftLastWriteTime.dwHighDateTime, Int64) << 32) + find_data.ftLastWriteTime.dwLowDateTime).ToLocalTime      '最終更新日時
+            _creation_time = DateTime.FromFileTimeUtc((CType(find_data.ftCreationTime.dwHighDateTime, Int64) << 32) + find_data.ftCreationTime.dwLowDateTime)    '作成日時
+            _last_access_time = DateTime.FromFileTimeUtc((CType(find_data.ftLastAccessTime.dwHighDateTime, Int64) << 32) + find_data.ftLastAccessTime.dwLowDateTime)    '最終アクセス日時
+            _last_write_time = DateTime.FromFileTimeUtc((CType(find_data.ftLastWriteTime.dwHighDateTime, Int64) << 32) + find_data.ftLastWriteTime.dwLowDateTime)      '最終更新日時
             ' The size is joined the same way: nFileSizeHigh 1 with nFileSizeLow 16 gives
             ' 4294967312 bytes.
             _length = (CType(find_data.nFileSizeHigh, Int64) << 32 Or find_data.nFileSizeLow)  'ファイルサイズ(バイト)
@@ -114,9 +114,9 @@ Namespace nMtp
                 If (NMtpGetStatus(FullPath, find_data) = True) Then
                     _read_flag = True
                     _attributes = find_data.dwFileAttributes
-                    _creation_time = DateTime.FromFileTime((CType(find_data.ftCreationTime.dwHighDateTime, Int64) << 32) + find_data.ftCreationTime.dwLowDateTime)              '【JACICコメント】作成時刻を取得します。（抽象クラス追加分）
-                    _last_access_time = DateTime.FromFileTime((CType(find_data.ftLastAccessTime.dwHighDateTime, Int64) << 32) + find_data.ftLastAccessTime.dwLowDateTime) '【JACICコメント】アクセス時刻を取得します。（抽象クラス追加分）
-                    _last_write_time = DateTime.FromFileTime((CType(find_data.ftLastWriteTime.dwHighDateTime, Int64) << 32) + find_data.ftLastWriteTime.dwLowDateTime)       '【JACICコメント】最終更新時刻を取得します。（抽象クラス追加分）
+                    _creation_time = DateTime.FromFileTimeUtc((CType(find_data.ftCreationTime.dwHighDateTime, Int64) << 32) + find_data.ftCreationTime.dwLowDateTime)              '【JACICコメント】作成時刻を取得します。（抽象クラス追加分）
+                    _last_access_time = DateTime.FromFileTimeUtc((CType(find_data.ftLastAccessTime.dwHighDateTime, Int64) << 32) + find_data.ftLastAccessTime.dwLowDateTime) '【JACICコメント】アクセス時刻を取得します。（抽象クラス追加分）
+                    _last_write_time = DateTime.FromFileTimeUtc((CType(find_data.ftLastWriteTime.dwHighDateTime, Int64) << 32) + find_data.ftLastWriteTime.dwLowDateTime)       '【JACICコメント】最終更新時刻を取得します。（抽象クラス追加分）
                     _length = (CType(find_data.nFileSizeHigh, Int64) << 32) + find_data.nFileSizeLow
                 End If
             End If
@@ -351,7 +351,7 @@ Namespace nMtp
                 If (Me.IsMtpDevice = False) Then
                     _last_write_time = value.ToUniversalTime
                     If (Me.IsDirectory) Then
-                        System.IO.Directory.SetLastWriteTime(FullPath, _last_write_time)
+                        System.IO.Directory.SetLastWriteTimeUtc(FullPath, _last_write_time)
                     Else
                         System.IO.File.SetLastWriteTimeUtc(FullPath, _last_write_time)
                     End If
