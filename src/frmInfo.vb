@@ -95,8 +95,6 @@ Public Class frmInfo
     ''' </summary>
     Private Sub frmInfo_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        Dim mSave As New clsSaveFile
-
         'Open時は保存先パスをセットする
         If SaveFolder <> String.Empty Then
             'データ読込み
@@ -204,7 +202,7 @@ Public Class frmInfo
             '左側のデータグリッドにデータを追加
             DgvCheckList.Rows.Add(buf.Key)
             '基本情報以外は一旦非表示
-            If (buf.Key = "基本情報") Or (buf.Key = "基本情報") Then
+            If buf.Key = "基本情報" Then
                 ' Only the basic-info child starts visible.
                 frmList(buf.Key).Visible = True
                 ' Sizing AutoScrollMinSize to the child gives the panel scroll bars whenever the
@@ -238,7 +236,7 @@ Public Class frmInfo
         ' folders can be opened. Subfolders whose path contains UserAddPhotos are never
         ' candidates.
         If tgtDir IsNot Nothing AndAlso tgtDir.Length > 0 Then
-            Dim _Time As DateTime = DateTime.Now
+            Dim rootTime As DateTime
             Dim maxTime As DateTime = DateTime.MinValue
             ' Receives the full path of a subfolder SAVE.xml only when one is judged newer than
             ' the root file. An empty value means the root file is used.
@@ -246,7 +244,7 @@ Public Class frmInfo
 
             'ルートのフォルダに格納されている[SAVE.xml]は古いデータの可能性がある為
             'ルートに格納されているデータの保存時間を取得
-            _Time = System.IO.File.GetLastWriteTime(SaveFolder & "\SAVE.xml")
+            rootTime = System.IO.File.GetLastWriteTime(SaveFolder & "\SAVE.xml")
 
             ' 読込まれている保存データより最新の保存データが存在するか確認
             ' 存在する場合は比較対象を更新
@@ -255,7 +253,7 @@ Public Class frmInfo
                     maxTime = System.IO.File.GetLastWriteTime(elem & "\SAVE.xml")
 
                     ' 取得された比較対象がルート保存データより新しい場合、読込対象のXMLパスに格納
-                    If maxTime > _Time Then
+                    If maxTime > rootTime Then
                         maxSaveFolder = elem & "\SAVE.xml"
                     End If
                 End If
@@ -820,7 +818,7 @@ Public Class frmInfo
             ' Exactly one child is made visible: the one whose key equals the clicked row's text.
             ' Every other child is hidden in the Else branch.
             If CurrentBui = key Then
-                DirectCast(frmList(key), cldBase).Visible = True
+                frmList(key).Visible = True
 
                 '不具合対応
                 DirectCast(frmList(key), cldBase).pSel_Refresh()
@@ -830,17 +828,15 @@ Public Class frmInfo
                 Sub2Split.Panel1.AutoScrollMinSize = New Size(frmList(key).Width, frmList(key).Height)
 
 
-                If CurrentBui = "基本情報" Or CurrentBui = "基本情報" Then
+                If CurrentBui = "基本情報" Then
 
                     'ユーザーコントロールからデータを収集
                     Dim SaveData As New Inspection
                     ' For basic info, every child writes into a fresh Inspection rather than into
                     ' Data. The summary then reflects the current screen contents without altering
                     ' Data.
-                    Dim tmpBase As cldBase
                     For Each cld In frmList.Values
-                        tmpBase = DirectCast(cld, cldBase)
-                        tmpBase.Save(SaveData)
+                        DirectCast(cld, cldBase).Save(SaveData)
                     Next
 
                     ' ViewPartsInfo exists on the type-specific basic-info child, so the cast
@@ -900,10 +896,8 @@ Public Class frmInfo
 
 
         'ユーザーコントロールからデータを収集
-        Dim tmpBase As cldBase
         For Each cld In frmList.Values
-            tmpBase = DirectCast(cld, cldBase)
-            tmpBase.Save(Data)
+            DirectCast(cld, cldBase).Save(Data)
         Next
 
         '実引数に、Dataを指定する文
@@ -1045,7 +1039,7 @@ Public Class frmInfo
         Next
 
         If bFlag = True Then
-            btnPhoto.Text = ("写真：非表示")
+            btnPhoto.Text = "写真：非表示"
 
             pForm.Type = InpType
             pForm.Bui = CurrentBui
@@ -1097,7 +1091,7 @@ Public Class frmInfo
         Next
 
         If bFlag = True Then
-            btnPhoto.Text = ("写真：表示")
+            btnPhoto.Text = "写真：表示"
             ' After Close and Dispose the form no longer appears in Application.OpenForms, so the
             ' next OpenPhotos builds a new instance.
             pForm.Close()
@@ -1303,10 +1297,8 @@ Public Class frmInfo
     Private Function IsData() As Boolean
         ' Copies every child's values into Data first, so the checks below and the save that
         ' follows see the screen contents.
-        Dim tmpBase As cldBase
         For Each cld In frmList.Values
-            tmpBase = DirectCast(cld, cldBase)
-            tmpBase.Save(Data)
+            DirectCast(cld, cldBase).Save(Data)
         Next
 
         ' A name made only of spaces counts as empty, because the folder is named after the
@@ -1364,10 +1356,8 @@ Public Class frmInfo
     Private Function GetDataAndIsUpdate() As Boolean
         ' Writes the screen into Data as a side effect, then compares its XML with the snapshot
         ' taken at load or at the last save. Any textual difference counts as a change.
-        Dim tmpBase As cldBase
         For Each cld In frmList.Values
-            tmpBase = DirectCast(cld, cldBase)
-            tmpBase.Save(Data)
+            DirectCast(cld, cldBase).Save(Data)
         Next
 
         GetDataAndIsUpdate = False

@@ -139,7 +139,7 @@ Namespace nMtp
                 Do
                     If (find_data.dwFileAttributes And FILE_ATTRIBUTE_DIRECTORY) = FILE_ATTRIBUTE_DIRECTORY _
                         And find_data.cFileName <> "." And find_data.cFileName <> ".." Then
-                        list.Add(System.IO.Path.Combine(path_name, find_data.cFileName.ToString))
+                        list.Add(System.IO.Path.Combine(path_name, find_data.cFileName))
                     End If
                 Loop While NMtpFindNextFile(handle, find_data)
                 NMtpFindClose(handle)
@@ -159,7 +159,7 @@ Namespace nMtp
             If handle <> INVALID_HANDLE_VALUE Then
                 Do
                     If (find_data.dwFileAttributes And FILE_ATTRIBUTE_DIRECTORY) = 0 Then
-                        list.Add(System.IO.Path.Combine(path_name, find_data.cFileName.ToString))
+                        list.Add(System.IO.Path.Combine(path_name, find_data.cFileName))
                     End If
                 Loop While NMtpFindNextFile(handle, find_data)
                 NMtpFindClose(handle)
@@ -178,7 +178,7 @@ Namespace nMtp
             handle = NMtpFindFirstFile(System.IO.Path.Combine(path_name, searchPattern), find_data)
             If handle <> INVALID_HANDLE_VALUE Then
                 Do
-                    list.Add(System.IO.Path.Combine(path_name, find_data.cFileName.ToString))
+                    list.Add(System.IO.Path.Combine(path_name, find_data.cFileName))
                 Loop While NMtpFindNextFile(handle, find_data)
                 NMtpFindClose(handle)
             End If

@@ -147,7 +147,7 @@ Namespace nMtp
         If (handle <> -1) Then
             Do
                 If (CheckDirectory(find_data.dwFileAttributes) = True) Then
-                    Dim name As String = find_data.cFileName.ToString
+                    Dim name As String = find_data.cFileName
                     If (IsDots(name) = False) Then
                         ' The pattern only decides whether this folder is added; the recursion
                         ' below happens in either case.
@@ -222,7 +222,7 @@ Namespace nMtp
         handle = NMtpFindFirstFile(Path.Combine(path_name, "*"), find_data)
         If (handle <> -1) Then
             Do
-                Dim name As String = find_data.cFileName.ToString
+                Dim name As String = find_data.cFileName
                 If (CheckDirectory(find_data.dwFileAttributes) = True) Then
                     If (IsDots(name) = False) Then GetFileList(Path.Combine(path_name, name), searchPattern, list)
                 Else
@@ -274,7 +274,7 @@ Namespace nMtp
         handle = NMtpFindFirstFile(Path.Combine(path_name, "*"), find_data)
         If (handle <> -1) Then
             Do
-                Dim name As String = find_data.cFileName.ToString
+                Dim name As String = find_data.cFileName
                 If (CheckDirectory(find_data.dwFileAttributes) = True) Then
                     If (IsDots(name) = False) Then
                         If (NMtpWildcardMatch(searchPattern, name) = True) Then list.Add(New FileSystemInfo(path_name, find_data))
@@ -302,7 +302,7 @@ Namespace nMtp
                 ' Unlike the other listings, each entry is built from its full path rather than
                 ' from the find data, so its attributes, times and size are fetched by GetStatus
                 ' when first used. Folder entries are skipped.
-                If (CheckDirectory(find_data.dwFileAttributes) = False) Then list.Add(New FileSystemInfo(Path.Combine(FullPath, find_data.cFileName.ToString)))
+                If (CheckDirectory(find_data.dwFileAttributes) = False) Then list.Add(New FileSystemInfo(Path.Combine(FullPath, find_data.cFileName)))
             Loop While (NMtpFindNextFile(handle, find_data) <> 0)
             NMtpFindClose(handle)
         End If
