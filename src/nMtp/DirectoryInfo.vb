@@ -144,7 +144,7 @@ Namespace nMtp
 
         handle = NMtpFindFirstFile(Path.Combine(path_name, "*"), find_data)
         ' Any handle other than -1 is an open search that is closed after the loop.
-        If (handle <> -1) Then
+        If (handle <> INVALID_HANDLE_VALUE) Then
             Do
                 If (CheckDirectory(find_data.dwFileAttributes) = True) Then
                     Dim name As String = find_data.cFileName
@@ -155,7 +155,7 @@ Namespace nMtp
                         GetDirectoryList(Path.Combine(path_name, name), searchPattern, list)
                     End If
                 End If
-            Loop While (NMtpFindNextFile(handle, find_data) <> 0)
+            Loop While NMtpFindNextFile(handle, find_data)
             ' The handle is closed once the entries run out; when the search never opened there is
             ' nothing to close.
             NMtpFindClose(handle)
@@ -184,10 +184,10 @@ Namespace nMtp
         ' The pattern goes straight to the native finder, so only entries at this level are
         ' returned, and only the folders among them other than "." and ".." are kept.
         handle = NMtpFindFirstFile(Path.Combine(FullPath, searchPattern), find_data)
-        If (handle <> -1) Then
+        If (handle <> INVALID_HANDLE_VALUE) Then
             Do
                 If (CheckDirectory(find_data.dwFileAttributes) = True) AndAlso (IsDots(find_data.cFileName) = False) Then list.Add(New DirectoryInfo(FullPath, find_data))
-            Loop While (NMtpFindNextFile(handle, find_data) <> 0)
+            Loop While NMtpFindNextFile(handle, find_data)
             NMtpFindClose(handle)
         End If
 
@@ -220,7 +220,7 @@ Namespace nMtp
         Dim find_data As New WIN32_FIND_DATA
 
         handle = NMtpFindFirstFile(Path.Combine(path_name, "*"), find_data)
-        If (handle <> -1) Then
+        If (handle <> INVALID_HANDLE_VALUE) Then
             Do
                 Dim name As String = find_data.cFileName
                 If (CheckDirectory(find_data.dwFileAttributes) = True) Then
@@ -228,7 +228,7 @@ Namespace nMtp
                 Else
                     If (NMtpWildcardMatch(searchPattern, name) = True) Then list.Add(New FileInfo(path_name, find_data))
                 End If
-            Loop While (NMtpFindNextFile(handle, find_data) <> 0)
+            Loop While NMtpFindNextFile(handle, find_data)
             NMtpFindClose(handle)
         End If
     End Sub
@@ -243,10 +243,10 @@ Namespace nMtp
 
         ' Single level, with the pattern handed to the finder and folder entries dropped.
         handle = NMtpFindFirstFile(Path.Combine(FullPath, searchPattern), find_data)
-        If (handle <> -1) Then
+        If (handle <> INVALID_HANDLE_VALUE) Then
             Do
                 If (CheckDirectory(find_data.dwFileAttributes) = False) Then list.Add(New FileInfo(FullPath, find_data))
-            Loop While (NMtpFindNextFile(handle, find_data) <> 0)
+            Loop While NMtpFindNextFile(handle, find_data)
             NMtpFindClose(handle)
         End If
 
@@ -272,7 +272,7 @@ Namespace nMtp
         Dim find_data As New WIN32_FIND_DATA
 
         handle = NMtpFindFirstFile(Path.Combine(path_name, "*"), find_data)
-        If (handle <> -1) Then
+        If (handle <> INVALID_HANDLE_VALUE) Then
             Do
                 Dim name As String = find_data.cFileName
                 If (CheckDirectory(find_data.dwFileAttributes) = True) Then
@@ -283,7 +283,7 @@ Namespace nMtp
                 Else
                     If (NMtpWildcardMatch(searchPattern, name) = True) Then list.Add(New FileSystemInfo(path_name, find_data))
                 End If
-            Loop While (NMtpFindNextFile(handle, find_data) <> 0)
+            Loop While NMtpFindNextFile(handle, find_data)
             NMtpFindClose(handle)
         End If
     End Sub
@@ -297,13 +297,13 @@ Namespace nMtp
         Dim list As New List(Of FileSystemInfo)
 
         handle = NMtpFindFirstFile(Path.Combine(FullPath, searchPattern), find_data)
-        If (handle <> -1) Then
+        If (handle <> INVALID_HANDLE_VALUE) Then
             Do
                 ' Unlike the other listings, each entry is built from its full path rather than
                 ' from the find data, so its attributes, times and size are fetched by GetStatus
                 ' when first used. Folder entries are skipped.
                 If (CheckDirectory(find_data.dwFileAttributes) = False) Then list.Add(New FileSystemInfo(Path.Combine(FullPath, find_data.cFileName)))
-            Loop While (NMtpFindNextFile(handle, find_data) <> 0)
+            Loop While NMtpFindNextFile(handle, find_data)
             NMtpFindClose(handle)
         End If
 

@@ -100,7 +100,6 @@ Namespace nMtp
         Public Shared Function Exists(path_name As String) As Boolean
             Directory.CheckInvalidPathName(path_name, False)
             Dim find_data As New WIN32_FIND_DATA
-            find_data = Nothing
             If NMtpGetStatus(path_name, find_data) Then
                 If (find_data.dwFileAttributes And FILE_ATTRIBUTE_DIRECTORY) = 0 Then
                     Return True
@@ -115,15 +114,13 @@ Namespace nMtp
             Dim result As New DateTime
             '
             Directory.CheckInvalidPathName(path_name, False)
-            find_data = Nothing
-            result = Nothing
             If NMtpGetStatus(path_name, find_data) Then
                 If (find_data.dwFileAttributes And FILE_ATTRIBUTE_DIRECTORY) = 0 Then
-                    If time_type = 1 Then
+                    If time_type = timeLastWrite Then
                         result = DateTime.FromFileTimeUtc((CType(find_data.ftLastWriteTime.dwHighDateTime, Long) << 32) + find_data.ftLastWriteTime.dwLowDateTime)
-                    ElseIf time_type = 0 Then
+                    ElseIf time_type = timeCreation Then
                         result = DateTime.FromFileTimeUtc((CType(find_data.ftCreationTime.dwHighDateTime, Long) << 32) + find_data.ftCreationTime.dwLowDateTime)
-                    ElseIf time_type = 2 Then
+                    ElseIf time_type = timeLastAccess Then
                         result = DateTime.FromFileTimeUtc((CType(find_data.ftLastAccessTime.dwHighDateTime, Long) << 32) + find_data.ftLastAccessTime.dwLowDateTime)
                     End If
                 End If
@@ -142,27 +139,27 @@ Namespace nMtp
             Return result
         End Function
         Public Shared Function GetCreationTime(path_name As String) As DateTime
-            Return GetTime(path_name, 0, True)
+            Return GetTime(path_name, timeCreation, True)
         End Function
 
         Public Shared Function GetCreationTimeUtc(path_name As String) As DateTime
-            Return GetTime(path_name, 0, False)
+            Return GetTime(path_name, timeCreation, False)
         End Function
         '
         Public Shared Function GetLastWriteTime(path_name As String) As DateTime
-            Return GetTime(path_name, 1, True)
+            Return GetTime(path_name, timeLastWrite, True)
         End Function
         '
         Public Shared Function GetLastWriteTimeUtc(path_name As String) As DateTime
-            Return GetTime(path_name, 1, False)
+            Return GetTime(path_name, timeLastWrite, False)
         End Function
         '
         Public Shared Function GetLastAccessTime(path_name As String) As DateTime
-            Return GetTime(path_name, 2, True)
+            Return GetTime(path_name, timeLastAccess, True)
         End Function
         '
         Public Shared Function GetLastAccessTimeUtc(path_name As String) As DateTime
-            Return GetTime(path_name, 2, False)
+            Return GetTime(path_name, timeLastAccess, False)
         End Function
 
 #End Region
